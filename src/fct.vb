@@ -1,0 +1,24 @@
+''' <summary>
+''' Log and shutdown state shared by the menu handlers of Form1.
+''' </summary>
+Module fct
+
+    ''' <summary>
+    ''' Set by MyCallback when the OPC server shuts down; ends the loops of Test 2.
+    ''' </summary>
+    Public IsShutdown As Boolean
+
+    'Neue Zeile ins Protokoll der Hauptform, die neueste bleibt sichtbar
+    Public Sub WriteLog(ByVal text As String)
+        Form1.ListBox.Items.Add(text)
+        Form1.ListBox.TopIndex = Form1.ListBox.Items.Count - 1
+    End Sub
+
+    'Callback für das OnShutdown-Event des OPC Servers
+    Public Function MyCallback(ByVal szReasion As Integer) As Integer
+        WriteLog("OPC Server wird beendet. Grund=" & szReasion)
+        IsShutdown = True
+        Return 0
+    End Function
+
+End Module
