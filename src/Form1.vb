@@ -2,13 +2,17 @@ Imports OPC_Test.PB
 
 Public Class Form1
     ''' <summary>
-    ''' Set only by the Stop menu handler and read by the cyclic loop in Test2Start. The Stop click
-    ''' can run only because that loop calls DoEvents on the same UI thread.
+    ''' Set by the Stop menu handler and when the form closes, and read by the cyclic loop in
+    ''' Test2Start. Either can run only because that loop calls DoEvents on the same UI thread.
     ''' </summary>
     Dim Test2Stop As Boolean
 
     Private Sub BeendenToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BeendenToolStripMenuItem.Click
         Me.Close()
+    End Sub
+
+    Private Sub Form1_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+        Test2Stop = True 'beendet auch die Endlosschleife in Test2Start
     End Sub
 
     ' Synchrones Lesen eines Items
@@ -73,12 +77,12 @@ Public Class Form1
             End If
             test = test + 1
             ' The counter goes up only on reads that succeed without good quality. Offline is
-            ' reported after 11 such reads (test = 11 > 10), with only DoEvents between them and
-            ' no wait.
+            ' reported after 11 such reads (test = 11 > 10), with a one-second pause between them.
             If test > 10 Then
                 fct.WriteLog("PLC Offline")
                 GoTo CLOSE
             End If
+            System.Threading.Thread.Sleep(1000)
             My.Application.DoEvents()
         Loop
         ' val and qual come from the last read in the loop, the one whose quality was 192.
@@ -215,6 +219,7 @@ CLOSE:
                 fct.WriteLog("PLC Offline")
                 GoTo CLOSE
             End If
+            System.Threading.Thread.Sleep(1000)
             My.Application.DoEvents()
         Loop
         fct.WriteLog("PLC Online: Value=" & val & " - Quality= " & OpcGetQualityText(qual))
@@ -363,6 +368,7 @@ CLOSE:
                 fct.WriteLog("PLC Offline")
                 GoTo CLOSE
             End If
+            System.Threading.Thread.Sleep(1000)
             My.Application.DoEvents()
         Loop
         fct.WriteLog("PLC Online: Value=" & val & " - Quality= " & OpcGetQualityText(qual))
@@ -487,6 +493,7 @@ CLOSE:
                 fct.WriteLog("PLC Offline")
                 GoTo CLOSE
             End If
+            System.Threading.Thread.Sleep(1000)
             My.Application.DoEvents()
         Loop
         fct.WriteLog("PLC Online: Value=" & val & " - Quality= " & OpcGetQualityText(qual))

@@ -9,15 +9,19 @@ Public Class Form1Tests
 
     Private Shared ReadOnly Closing As String() = {"OPC Gruppe trennen", "Ok. Result=0", "OPC Verbindung trennen", "Ok. Result=0"}
 
+    Private Shared ReadOnly Test2Closing As String() = {"OPC Gruppe trennen", "Ok. Result=0", "OPC Shutdown trennen", "Ok. Result=0",
+                                                        "OPC Verbindung trennen", "Ok. Result=0", "Ende."}
+
     ''' <summary>
-    ''' Writes the item file (none for Nothing), lets click drive the main form and gives its log.
+    ''' Writes the item file (none for Nothing), lets click drive the main form and gives the log
+    ''' of the default instance, a new one should the form have been closed.
     ''' </summary>
     Private Function Run(lines As String, click As Action(Of OPC_Test.Form1)) As String()
         If lines Is Nothing Then File.Delete(items) Else File.WriteAllText(items, lines)
         Environment.SetEnvironmentVariable("PBOPC_ITEMS", items)
         Dim form = OPC_Test.My.MyProject.Forms.Form1
         click(form)
-        Dim log = form.ListBox.Items.Cast(Of String)().ToArray()
+        Dim log = OPC_Test.My.MyProject.Forms.Form1.ListBox.Items.Cast(Of String)().ToArray()
         OPC_Test.My.MyProject.Forms.Form1 = Nothing
         Return log
     End Function
@@ -76,8 +80,16 @@ Public Class Form1Tests
         Dim log = RunTest2(Sub(form) form.Test2StopToolStripMenuItem.PerformClick())
         Assert.False(OPC_Test.fct.IsShutdown)
         Assert.Equal("Value=5 - Quality= Good", log(log.Length - 8))
-        Assert.Equal({"OPC Gruppe trennen", "Ok. Result=0", "OPC Shutdown trennen", "Ok. Result=0",
-                      "OPC Verbindung trennen", "Ok. Result=0", "Ende."}, log.Skip(log.Length - 7))
+        Assert.Equal(Test2Closing, log.Skip(log.Length - 7))
+    End Sub
+
+    <Fact>
+    Public Sub Test2EndsWhenTheFormCloses()
+        Dim log = RunTest2(Sub(form)
+                               form.Show()
+                               form.BeendenToolStripMenuItem.PerformClick()
+                           End Sub)
+        Assert.Equal(Test2Closing, log)
     End Sub
 
     <Fact>
