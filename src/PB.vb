@@ -29,7 +29,7 @@ Module PB
     Declare Unicode Function OpcGetLastError Lib "PBOPC.dll" () As Integer
     ''' <summary>
     ''' The marshaler copies the returned text and frees the native string with CoTaskMemFree, so
-    ''' the DLL must allocate it that way. The same applies to 142 and 172.
+    ''' the DLL must allocate it that way. The same applies to OpcGetQualityText and OpcIsShutdownText.
     ''' </summary>
     Declare Unicode Function OpcGetErrorString Lib "PBOPC.dll" (ByVal OpcServer As Integer, ByVal ErrorNumber As Integer) As String
     Declare Unicode Function OpcGetQualityText Lib "PBOPC.dll" (ByVal qnr As Integer) As String
