@@ -88,6 +88,6 @@ Module PB
     Declare Unicode Function OpcSetShutdownCallBack Lib "PBOPC.dll" (ByVal ShutdownObject As Integer, ByVal Callback As MyCallback) As Integer
 
     'Callback for OnShutdown-Event
-    Delegate Function MyCallback(ByVal szReasion As Integer) As Integer
+    Delegate Function MyCallback(ByVal Reason As Integer) As Integer
 
 End Module

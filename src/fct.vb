@@ -15,8 +15,8 @@ Module fct
     End Sub
 
     'Callback für das OnShutdown-Event des OPC Servers
-    Public Function MyCallback(ByVal szReasion As Integer) As Integer
-        WriteLog("OPC Server wird beendet. Grund=" & szReasion)
+    Public Function MyCallback(ByVal Reason As Integer) As Integer
+        WriteLog("OPC Server wird beendet. Grund=" & Reason)
         IsShutdown = True
         Return 0
     End Function
