@@ -27,10 +27,10 @@ Public Class Form1
         ' Has 11 elements. Only itemid(0) is used here.
         Dim itemid(10) As Integer
         Dim groupid As Integer
-        Const localhost As String = "INAT TCPIPH1 OPC Server"
+        Const servername As String = "INAT TCPIPH1 OPC Server"
 
         fct.WriteLog("OPC Verbindung starten...")
-        Dim serverid As Integer = OpcConnect(localhost, "")
+        Dim serverid As Integer = OpcConnect(servername, "")
         If serverid = 0 Then
             ' No server handle exists yet, so 0 is passed and the code comes from OpcGetLastError
             ' rather than a return value.
@@ -149,13 +149,13 @@ CLOSE:
         Dim shutid As Integer
         Dim serverid As Integer
         Dim oldcallback As Integer
-        Const localhost As String = "INAT TCPIPH1 OPC Server"
+        Const servername As String = "INAT TCPIPH1 OPC Server"
         ' Reset on every start, because a Stop click from the previous run would otherwise skip
         ' the cyclic read.
         Test2Stop = False
 
         fct.WriteLog("OPC Verbindung starten...")
-        serverid = OpcConnect(localhost, "")
+        serverid = OpcConnect(servername, "")
         If serverid = 0 Then
             errstr = OpcGetErrorString(0, OpcGetLastError())
             fct.WriteLog(errstr)
@@ -287,10 +287,10 @@ CLOSE:
         ' Sized 11 like itemid. Only the first five entries are filled by the read.
         Dim rQuality(10) As Integer 'Qualiltätsangabe bzw. Verbindungsangabe der Prozeßdaten
         Dim rResult(10) As Integer 'ErrorNumber vom Message String der ActiveX/OPC-Objects
-        Const localhost As String = "INAT TCPIPH1 OPC Server"
+        Const servername As String = "INAT TCPIPH1 OPC Server"
 
         fct.WriteLog("OPC Verbindung starten...")
-        Dim serverid As Integer = OpcConnect(localhost, "")
+        Dim serverid As Integer = OpcConnect(servername, "")
         If serverid = 0 Then
             errstr = OpcGetErrorString(0, OpcGetLastError())
             fct.WriteLog(errstr)
@@ -414,10 +414,10 @@ CLOSE:
         ' Erzeugen von leeren Arrays: Schreiben von 5 Variableninhalten zugleich aus einem Array
         Dim wVal(10) As Object 'Werte der Prozeßdaten
         Dim wResult(10) As Integer 'ErrorNumber vom Message String der ActiveX/OPC-Objects
-        Const localhost As String = "INAT TCPIPH1 OPC Server"
+        Const servername As String = "INAT TCPIPH1 OPC Server"
 
         fct.WriteLog("OPC Verbindung starten...")
-        Dim serverid As Integer = OpcConnect(localhost, "")
+        Dim serverid As Integer = OpcConnect(servername, "")
         If serverid = 0 Then
             errstr = OpcGetErrorString(0, OpcGetLastError())
             fct.WriteLog(errstr)
