@@ -4,7 +4,7 @@
 Module fct
 
     ''' <summary>
-    ''' Set by MyCallback when the OPC server shuts down; ends the loops of Test 2.
+    ''' Set by MyCallback when the OPC server shuts down; ends Test 2's cyclic read.
     ''' </summary>
     Public IsShutdown As Boolean
 
